@@ -291,7 +291,7 @@ Public Class WADMetadataGeneration
             End If
         Next
 
-        l_xnlfix = sMDNEWSTRINGXDOC.SelectNodes("m:biwadmd/m:mitemdata/m:mitemdata[@dt='VAL']", BINamespaceManager.xmlnsmgr)
+        l_xnlfix = sMDNEWSTRINGXDOC.SelectNodes("m:biwadmd/m:mitemdata/m:id[@dt='VAL']", BINamespaceManager.xmlnsmgr)
         Dim lValidation As String = ""
         For Each lel_ As XmlElement In l_xnlfix
             Dim linnam As String = lel_.GetAttribute("in")
@@ -356,7 +356,7 @@ Public Class WADMetadataGeneration
         Dim ldtsTS As New DTSTableStyles
 
         Try
-            ldtsTS.ReadXml(i_rootdirFN & Resources.DTSTableStylesUSER)
+            ldtsTS.ReadXml(i_rootdirFN & StripBWURN(Resources.DTSTableStylesUSER))
         Catch lex As Exception
 
         End Try
@@ -374,7 +374,7 @@ Public Class WADMetadataGeneration
         Dim ldtsMD As New WADStyleSheetServices.DTSMimeDirectories
 
         Try
-            ldtsMD.ReadXml(i_rootdirFN & Resources.DTSMimeDirectoriesUSER)
+            ldtsMD.ReadXml(i_rootdirFN & StripBWURN(Resources.DTSMimeDirectoriesUSER))
         Catch lex As Exception
 
         End Try
@@ -1134,7 +1134,7 @@ Public Class WADMetadataGeneration
                 Log.Push(Log.Level.Debug, "$ Not connected, Attempt to load static metadata...")
                 ' Offline, the file named by the -fmd argument is read, or the default path when
                 ' the argument is absent.
-                lspOut = FileToStringFN(BExEnvironment.Commandline.ArgValue("-fmd", "c:\temp\wadmd\wad_40metadata_all.xml"))
+                lBINFO = FileToStringFN(BExEnvironment.Commandline.ArgValue("-fmd", "c:\temp\wadmd\wad_40metadata_all.xml"))
             End If
             RecordProgress(12, WADR3Text.WADText("883", "Cleaning Temporary Folder"), Nothing)
             '
