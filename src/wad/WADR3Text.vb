@@ -23,8 +23,8 @@ Namespace Global.com.sap.bi.et.wad.wadconst
 
     Public Class GlobalConst
         Public Class Fonts
-            ''' <summary>The sans serif family present on this system.</summary>
-            Public Shared ReadOnly EnhancedFontFamily As String = System.Drawing.FontFamily.GenericSansSerif.Name
+            ''' <summary>The dialogs' sizes are laid out for this family's metrics.</summary>
+            Public Const EnhancedFontFamily As String = "Arial"
         End Class
     End Class
 
