@@ -1,0 +1,31 @@
+Imports com.sap.bi.et.common.appl
+Imports com.sap.bi.et.wad.WADMetadataGeneration
+Imports Result = com.sap.bi.et.wad.WADMetadataGeneration.WADMetadataGeneration.EnumMetaDataSyncResult
+
+Public Class MetadataCheckTests
+
+    <Fact>
+    Public Sub EmptyFolderIsDownloadedThenFoundCurrent()
+        Connect()
+        Dim lDir As String = NewMetadataDir()
+        Assert.Equal(Result.UPDATED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+        Assert.True(File.Exists(Live(lDir, "schema/taglist.xml")))
+        Assert.Equal(Result.OK, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+    End Sub
+
+    <Fact>
+    Public Sub LowerRevisionOrNewerServerStampDownloadsAgain()
+        Connect()
+        Dim lDir As String = NewMetadataDir()
+        Assert.Equal(Result.UPDATED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+
+        File.WriteAllText(Live(lDir, "revision.txt"), (Frontend.Revision() - 1).ToString)
+        Assert.Equal(Result.UPDATED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+        Assert.Equal(Frontend.Revision().ToString, File.ReadAllText(Live(lDir, "revision.txt")))
+
+        File.WriteAllText(Live(lDir, "timestamp.txt"), "20240115092959")
+        Assert.Equal(Result.UPDATED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+        Assert.Equal("20240115093000", File.ReadAllText(Live(lDir, "timestamp.txt")))
+    End Sub
+
+End Class
