@@ -1,4 +1,5 @@
 Imports com.sap.bi.et.common.appl
+Imports com.sap.bi.et.Communication
 Imports com.sap.bi.et.wad.WADMetadataGeneration
 Imports Result = com.sap.bi.et.wad.WADMetadataGeneration.WADMetadataGeneration.EnumMetaDataSyncResult
 
@@ -26,6 +27,19 @@ Public Class MetadataCheckTests
         File.WriteAllText(Live(lDir, "timestamp.txt"), "20240115092959")
         Assert.Equal(Result.UPDATED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
         Assert.Equal("20240115093000", File.ReadAllText(Live(lDir, "timestamp.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub LogonToAMissingSystemIsRefused()
+        Connect()
+        Disconnect()
+        Try
+            Environment.SetEnvironmentVariable("BEXWAD_SYSTEM", Path.Combine(SystemDir, "missing"))
+            Assert.False(CommunicationFactory.LogOn(Nothing, False, BExSAPConnection.BExDebugLevel.Init))
+            Assert.False(CommunicationFactory.Connected)
+        Finally
+            Connect()
+        End Try
     End Sub
 
 End Class
