@@ -8,11 +8,10 @@ Namespace Global.com.sap.bi.et.common.BExXMLServices
         Public Function TransformByRule(ByVal iRule As String, Optional ByVal iArgs As BExXSLTArgumentList = Nothing) As BExXMLDoc
             Dim lXslt As New System.Xml.Xsl.XslCompiledTransform
             lXslt.Load(BExFileServices.ResolveFilename(iRule), New System.Xml.Xsl.XsltSettings(True, False), New XmlUrlResolver)
-            Dim lOut As New MemoryStream
-            lXslt.Transform(Me, iArgs, lOut)
-            lOut.Position = 0
             Dim lDoc As New BExXMLDoc
-            lDoc.Load(lOut)
+            Using lW As XmlWriter = lDoc.CreateNavigator().AppendChild()
+                lXslt.Transform(Me, iArgs, lW)
+            End Using
             Return lDoc
         End Function
 
