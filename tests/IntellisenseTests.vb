@@ -16,8 +16,12 @@ Public Class IntellisenseTests
     Private Function Generate() As dtsIS
         Connect()
         NewMetadataDir()
+        Return GenerateFrom(cMD)
+    End Function
+
+    Private Function GenerateFrom(ByVal iMD As String) As dtsIS
         Dim lDoc As New BExXMLDoc
-        lDoc.LoadXml(cMD)
+        lDoc.LoadXml(iMD)
         Dim lDTS As dtsIS = Nothing
         WADRTFIsGenerateDB.GenerateIntellisenseDTS(lDoc, Path.Combine(SystemDir, "files") & "/", Nothing, lDTS)
         Return lDTS
@@ -90,11 +94,8 @@ Public Class IntellisenseTests
         File.Copy(Path.Combine(SystemDir, "files/070/EN/transform/rules/Generic2Compact.xsl"), Live(lDir, "transform/rules/Generic2Compact.xsl"))
         File.WriteAllText(Live(lDir, "schema/taglist.xml"), _
             "<bi:TAGLIST xmlns:bi='http://xml.sap.com/2005/01/bi/wad/bisp'><bi:TAG genericname='item' genericattrname='type' name='TABLE'/></bi:TAGLIST>")
-        Dim lDoc As New BExXMLDoc
-        lDoc.LoadXml("<m:biwadmd xmlns:m='urn:bi:wad:metadata'><m:mitems><m:it in='TABLE' ic='ITE'/></m:mitems><m:mitemdata>" & _
+        Dim lDTS As dtsIS = GenerateFrom("<m:biwadmd xmlns:m='urn:bi:wad:metadata'><m:mitems><m:it in='TABLE' ic='ITE'/></m:mitems><m:mitemdata>" & _
             "<m:id dt='ISN' in='TABLE' da='&lt;bi:item name=""TABLE_1"" type=""TABLE"" xmlns:bi=""http://xml.sap.com/2005/01/bi/wad/bisp""/&gt;'/></m:mitemdata></m:biwadmd>")
-        Dim lDTS As dtsIS = Nothing
-        WADRTFIsGenerateDB.GenerateIntellisenseDTS(lDoc, Path.Combine(SystemDir, "files") & "/", Nothing, lDTS)
         Assert.StartsWith("TABLE name=""TABLE_1""", CStr(Row(lDTS, 10811)("INITIALINSERT")))
     End Sub
 
