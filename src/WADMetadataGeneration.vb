@@ -220,11 +220,14 @@ Public Class WADMetadataGeneration
         Log.Push("GenerateIntellisenseDB:Start")
         ' Generator progress is forwarded through RecordProgress only until RemoveHandler below.
         AddHandler WADRTFIsGenerateDB.Progress, AddressOf RecordProgress
-        WADRTFIsGenerateDB.GenerateIntellisenseDTS( _
-        sMDNEWSTRINGXDOC, iRootPrefix, _
-        iRootDirFN & StripBWURN(Resources.DTSIS))
+        Try
+            WADRTFIsGenerateDB.GenerateIntellisenseDTS( _
+            sMDNEWSTRINGXDOC, iRootPrefix, _
+            iRootDirFN & StripBWURN(Resources.DTSIS))
 
-        RemoveHandler WADRTFIsGenerateDB.Progress, AddressOf RecordProgress
+        Finally
+            RemoveHandler WADRTFIsGenerateDB.Progress, AddressOf RecordProgress
+        End Try
         Log.Push("GenerateIntellisenseDB:End")
     End Sub
 
@@ -514,7 +517,7 @@ Public Class WADMetadataGeneration
                 ltree0.Save(i_rootdirFN & StripBWURN(Resources.ItemTree0xml))
             Else
                 Dim ltree0 As New BExXMLDoc
-                ltree0.LoadXml(i_rootdirFN & StripBWURN(Resources.ItemTree0xml))
+                ltree0.Load(i_rootdirFN & StripBWURN(Resources.ItemTree0xml))
             End If
         End If
     End Sub
@@ -673,6 +676,7 @@ Public Class WADMetadataGeneration
                            & WADR3Text.WADText("674", "Please contact an administrator."), MsgBoxStyle.Critical, _
                        WADR3Text.WADText("330", "BEx Web Application Designer Metadata Download"))
                     lResult = EnumMetaDataSyncResult.ABORTED
+                    cDownloadAttempNumber = 0
                     Return lResult
 
                 ElseIf Not lTargetDir = String.Empty Then

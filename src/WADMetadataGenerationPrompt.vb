@@ -16,6 +16,13 @@ Public Class WADMetaDataGenerationPrompt
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         ' This overrides the Cancel result set on the button.
         DialogResult = System.Windows.Forms.DialogResult.Abort
+        ' An abort during the download stops its thread and timer and detaches the generator.
+        If Not mThread Is Nothing Then
+            Timer1.Stop()
+            mThread.Abort()
+            RemoveHandler mMDGenerator.Progress, AddressOf OnProgress
+            RemoveHandler mMDGenerator.SetDidYouKnow, AddressOf OnSetDidYouKnow
+        End If
         Me.Close()
     End Sub
 

@@ -375,7 +375,7 @@ Public Class WADRTFIsGenerateDB
                     Dim initialinsert As String = ObtainInitialInsertMDItem(Attribute, iTempDownloadPathPrefix, "CMD")
                     Dim mvitem As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(initialinsert, ">")
                     If mvitem.Success Then
-                        cursorpos = mvitem.Groups(1).Index
+                        cursorpos = mvitem.Index
                         initialinsert = initialinsert
                     End If
                     If lUnhideHidden OrElse (Not CheckIfHiddenGroup(Node) AndAlso Not CheckIfHiddenType(Node)) Then
@@ -418,7 +418,9 @@ Public Class WADRTFIsGenerateDB
                         ' The head match ties the text before the cursor to the value
                         ' category. For parameter X, "<bi:X value="" is 13 characters long. It
                         ' is keyed by the ID of the parameter's last value.
-                        .HEADMATCH.AddHEADMATCHRow(Indx, tHeadString, "BI__" + tPName, tHeadString.Length, 0, 0)
+                        If lUnhideHidden OrElse (Not CheckIfHiddenGroup(Node) AndAlso Not CheckIfHiddenType(Node)) Then
+                            .HEADMATCH.AddHEADMATCHRow(Indx, tHeadString, "BI__" + tPName, tHeadString.Length, 0, 0)
+                        End If
                     End If
                 Next
 
@@ -624,7 +626,7 @@ Public Class WADRTFIsGenerateDB
             Dim xstr As String = NiceNodeFragmentString(Node.FirstChild, 0)
             Return xstr.Substring(4) 'remove '<bi:' from start of parameter option
         Else
-            Return "<bi:" + iParamname + """ value=""""" + " />"
+            Return iParamname + " value=""""" + " />"
         End If
 
 

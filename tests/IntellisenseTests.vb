@@ -19,11 +19,11 @@ Public Class IntellisenseTests
         Return GenerateFrom(cMD)
     End Function
 
-    Private Function GenerateFrom(ByVal iMD As String) As dtsIS
+    Private Function GenerateFrom(ByVal iMD As String, Optional ByVal iPrefix As String = Nothing) As dtsIS
         Dim lDoc As New BExXMLDoc
         lDoc.LoadXml(iMD)
         Dim lDTS As dtsIS = Nothing
-        WADRTFIsGenerateDB.GenerateIntellisenseDTS(lDoc, Path.Combine(SystemDir, "files") & "/", Nothing, lDTS)
+        WADRTFIsGenerateDB.GenerateIntellisenseDTS(lDoc, If(iPrefix, Path.Combine(SystemDir, "files") & "/"), Nothing, lDTS)
         Return lDTS
     End Function
 
@@ -83,6 +83,20 @@ Public Class IntellisenseTests
         Next
         Assert.StartsWith("B name="""" />", CStr(Row(lDTS, 10812)("INITIALINSERT")))
         Assert.Equal("SRC"" value=""$1"" text=""$2""/>", Row(lDTS, 4511)("INITIALINSERT"))
+    End Sub
+
+    <Fact>
+    Public Sub ParameterWithoutSnippetGetsItsNameAndAnEmptyValue()
+        Connect()
+        Dim lDir As String = NewMetadataDir()
+        Directory.CreateDirectory(Live(lDir, "CONFIG/SYSTEM"))
+        Directory.CreateDirectory(Live(lDir, "transform/rules"))
+        File.Copy(Path.Combine(SystemDir, "files/070/EN/CONFIG/SYSTEM/dtsIS_handcrafted.xml"), Live(lDir, "CONFIG/SYSTEM/dtsIS_handcrafted.xml"))
+        File.WriteAllText(Live(lDir, "transform/rules/RSWADMD2ItemParameterSnippet.xsl"), _
+            "<xsl:stylesheet version='1.0' xmlns:xsl='http://www.w3.org/1999/XSL/Transform'><xsl:template match='/'><SNIPPETS/></xsl:template></xsl:stylesheet>")
+        Dim lRow As DataRow = Row(GenerateFrom("<m:biwadmd xmlns:m='urn:bi:wad:metadata'><m:params><m:pa pn='P'/></m:params></m:biwadmd>", lDir), 5001)
+        Assert.Equal("P value="""" />", lRow("INITIALINSERT"))
+        Assert.Equal(9, lRow("CURSORPOS"))
     End Sub
 
     <Fact>

@@ -30,6 +30,25 @@ Public Class MetadataCheckTests
     End Sub
 
     <Fact>
+    Public Sub AbortStopsTheDownloadBeforeItPublishes()
+        Connect()
+        Dim lDir As String = NewMetadataDir()
+        Dim lThread As Reflection.FieldInfo = GetType(WADMetaDataGenerationPrompt).GetField("mThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Dim lPrompt As WADMetaDataGenerationPrompt = Nothing
+        Dim lTimer As New System.Windows.Forms.Timer With {.Interval = 20}
+        AddHandler lTimer.Tick, Sub()
+                                    lPrompt = System.Windows.Forms.Application.OpenForms.OfType(Of WADMetaDataGenerationPrompt)().FirstOrDefault()
+                                    If lPrompt Is Nothing OrElse lThread.GetValue(lPrompt) Is Nothing Then Return
+                                    lTimer.Stop()
+                                    CType(lPrompt.Controls.Find("btnCancel", True)(0), System.Windows.Forms.Button).PerformClick()
+                                End Sub
+        lTimer.Start()
+        Assert.Equal(Result.ABORTED, WADMetadataGeneration.AssureMetadataExistingAndCurrent())
+        Assert.True(CType(lThread.GetValue(lPrompt), Threading.Thread).Join(10000))
+        Assert.False(File.Exists(Live(lDir, "timestamp.txt")))
+    End Sub
+
+    <Fact>
     Public Sub LogonToAMissingSystemIsRefused()
         Connect()
         Disconnect()
