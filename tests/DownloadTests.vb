@@ -12,6 +12,8 @@ Public Class DownloadFixture
         Directory.CreateDirectory(Path.GetDirectoryName(lUser))
         File.WriteAllText(lUser, "<DTSTableStyles><TableStyle><NAME>PLAIN</NAME><CLASS>mine</CLASS></TableStyle>" & _
                                  "<TableStyle><NAME>OWN</NAME><CLASS>own</CLASS></TableStyle></DTSTableStyles>")
+        File.WriteAllText(Live(Dir, "CONFIG/USER/MimeDirectories.xml"), _
+            "<DTSMimeDirectories><MimeDirectory><DIRECTORY>own\</DIRECTORY></MimeDirectory></DTSMimeDirectories>")
         Call New WADMetadataGeneration().DownloadMetadata()
     End Sub
 
@@ -91,7 +93,9 @@ Public Class DownloadTests
         Assert.Equal("mine", lClass("PLAIN"))
         Assert.Equal("own", lClass("OWN"))
         Assert.Equal("tableStriped", lClass("STRIPED"))
-        Assert.Contains("mime", File.ReadAllText(Live(mD.Dir, "CONFIG/USER/MimeDirectories.xml")))
+        Dim lMimes As String = File.ReadAllText(Live(mD.Dir, "CONFIG/USER/MimeDirectories.xml"))
+        Assert.Contains("mime\preview\", lMimes)
+        Assert.Contains("own\", lMimes)
     End Sub
 
 End Class
