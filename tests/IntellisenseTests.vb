@@ -27,6 +27,12 @@ Public Class IntellisenseTests
         Return lDTS
     End Function
 
+    ''' <summary>Writes a file of the live folder, making its folder.</summary>
+    Private Sub PutLive(ByVal iDir As String, ByVal iName As String, ByVal iText As String)
+        Directory.CreateDirectory(Path.GetDirectoryName(Live(iDir, iName)))
+        File.WriteAllText(Live(iDir, iName), iText)
+    End Sub
+
     Private Function Row(ByVal iDTS As dtsIS, ByVal iID As Integer) As DataRow
         Return iDTS.ISINSERTS.Select("ID=" & iID).SingleOrDefault()
     End Function
@@ -89,10 +95,8 @@ Public Class IntellisenseTests
     Public Sub ParameterWithoutSnippetGetsItsNameAndAnEmptyValue()
         Connect()
         Dim lDir As String = NewMetadataDir()
-        Directory.CreateDirectory(Live(lDir, "CONFIG/SYSTEM"))
-        Directory.CreateDirectory(Live(lDir, "transform/rules"))
-        File.Copy(Path.Combine(SystemDir, "files/070/EN/CONFIG/SYSTEM/dtsIS_handcrafted.xml"), Live(lDir, "CONFIG/SYSTEM/dtsIS_handcrafted.xml"))
-        File.WriteAllText(Live(lDir, "transform/rules/RSWADMD2ItemParameterSnippet.xsl"), _
+        PutLive(lDir, "CONFIG/SYSTEM/dtsIS_handcrafted.xml", File.ReadAllText(Path.Combine(SystemDir, "files/070/EN/CONFIG/SYSTEM/dtsIS_handcrafted.xml")))
+        PutLive(lDir, "transform/rules/RSWADMD2ItemParameterSnippet.xsl", _
             "<xsl:stylesheet version='1.0' xmlns:xsl='http://www.w3.org/1999/XSL/Transform'><xsl:template match='/'><SNIPPETS/></xsl:template></xsl:stylesheet>")
         Dim lRow As DataRow = Row(GenerateFrom("<m:biwadmd xmlns:m='urn:bi:wad:metadata'><m:params><m:pa pn='P'/></m:params></m:biwadmd>", lDir), 5001)
         Assert.Equal("P value="""" />", lRow("INITIALINSERT"))
@@ -103,10 +107,8 @@ Public Class IntellisenseTests
     Public Sub GenericSnippetGetsTheCompactInsertOfItsTag()
         Connect()
         Dim lDir As String = NewMetadataDir()
-        Directory.CreateDirectory(Live(lDir, "schema"))
-        Directory.CreateDirectory(Live(lDir, "transform/rules"))
-        File.Copy(Path.Combine(SystemDir, "files/070/EN/transform/rules/Generic2Compact.xsl"), Live(lDir, "transform/rules/Generic2Compact.xsl"))
-        File.WriteAllText(Live(lDir, "schema/taglist.xml"), _
+        PutLive(lDir, "transform/rules/Generic2Compact.xsl", File.ReadAllText(Path.Combine(SystemDir, "files/070/EN/transform/rules/Generic2Compact.xsl")))
+        PutLive(lDir, "schema/taglist.xml", _
             "<bi:TAGLIST xmlns:bi='http://xml.sap.com/2005/01/bi/wad/bisp'><bi:TAG genericname='item' genericattrname='type' name='TABLE'/></bi:TAGLIST>")
         Dim lDTS As dtsIS = GenerateFrom("<m:biwadmd xmlns:m='urn:bi:wad:metadata'><m:mitems><m:it in='TABLE' ic='ITE'/></m:mitems><m:mitemdata>" & _
             "<m:id dt='ISN' in='TABLE' da='&lt;bi:item name=""TABLE_1"" type=""TABLE"" xmlns:bi=""http://xml.sap.com/2005/01/bi/wad/bisp""/&gt;'/></m:mitemdata></m:biwadmd>")
