@@ -179,7 +179,7 @@ Public Class WADRTFIsGenerateDB
                         Try
                             ' Leading whitespace is dropped so that the "<bi:" prefix test
                             ' sees the first real character.
-                            While innerstring <> [String].Empty AndAlso Char.IsWhiteSpace(innerstring(0))
+                            While innerstring <> String.Empty AndAlso Char.IsWhiteSpace(innerstring(0))
                                 innerstring = innerstring.Substring(1)
                             End While
 
@@ -306,18 +306,6 @@ Public Class WADRTFIsGenerateDB
                         RaiseEvent Progress(totalProgress, Nothing, tTaskStr & ": " & cTaskCounter.ToString & " of " & NodeList.Count.ToString)
                     End If
                     Attribute = Node.GetAttribute("in")
-                    Dim Id As XmlElement = tReferenceMDNode.SelectSingleNode("./m:mitemdata/m:id[@in='" & Attribute & "' and @dt='ISN'][1]", BINamespaceManager.xmlnsmgr)
-                    If Id IsNot Nothing Then
-                        Dim innerstring As String = Id.GetAttribute("da")
-                        While innerstring <> [String].Empty AndAlso Char.IsWhiteSpace(innerstring(0))
-                            innerstring = innerstring.Substring(1)
-                        End While
-                        If innerstring.StartsWith("<bi:") Then
-                            innerstring = innerstring.Substring(4)
-                        End If
-                    Else
-                        Dim x = Attribute & " name=""??""></bi:" & Attribute & ">"
-                    End If
                     Dim cursorpos As Integer = 0
                     ' The insert text comes from the snippet document or, failing that, from
                     ' the item metadata. The "??" placeholder is then removed, as in the BITAG
@@ -356,19 +344,6 @@ Public Class WADRTFIsGenerateDB
                     End If
 
                     Attribute = Node.GetAttribute("in")
-                    Dim Id As XmlElement = tReferenceMDNode.SelectSingleNode("./m:mitemdata/m:id[@in='" & Attribute & "' and @dt='ISN'][1]", BINamespaceManager.xmlnsmgr)
-                    If Id IsNot Nothing Then
-                        Dim innerstring As String = Id.GetAttribute("da")
-                        While innerstring <> [String].Empty AndAlso Char.IsWhiteSpace(innerstring(0))
-                            innerstring = innerstring.Substring(1)
-                        End While
-                        If innerstring.StartsWith("<bi:") Then
-                            innerstring = innerstring.Substring(4)
-                        End If
-                    Else
-                        Dim x = Attribute & " ></bi:" & Attribute & ">"
-
-                    End If
                     Dim cursorpos As Integer = 0
                     ' The CMD class selects a placeholder without a name attribute when no
                     ' snippet and no ISN data exist.
@@ -376,7 +351,6 @@ Public Class WADRTFIsGenerateDB
                     Dim mvitem As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(initialinsert, ">")
                     If mvitem.Success Then
                         cursorpos = mvitem.Index
-                        initialinsert = initialinsert
                     End If
                     If lUnhideHidden OrElse (Not CheckIfHiddenGroup(Node) AndAlso Not CheckIfHiddenType(Node)) Then
                         .ISINSERTS.AddISINSERTSRow("BICTAG", "<bi:" & Attribute, Attribute, Attribute, Indx, 0, initialinsert, cursorpos, String.Empty, _
@@ -495,19 +469,19 @@ Public Class WADRTFIsGenerateDB
                 ' any ID used twice, including IDs from the handcrafted file.
                 If BExTrace.TrcApp.TraceError Then
                     Dim CheckHash As Hashtable = New Hashtable()
-                    For Each [rRow] As dtsIS.ISINSERTSRow In .ISINSERTS.Rows
-                        Dim tTraceString = "CAT=" & [rRow].CAT & vbNewLine
-                        If [rRow].IsINITIALINSERTNull Then
+                    For Each rRow As dtsIS.ISINSERTSRow In .ISINSERTS.Rows
+                        Dim tTraceString = "CAT=" & rRow.CAT & vbNewLine
+                        If rRow.IsINITIALINSERTNull Then
                             tTraceString &= " INITIALINSERT=(null)"
-                            Log.Push("Initial Insert null!? " & tTraceString & [rRow].DISPLAYTEXT)
+                            Log.Push("Initial Insert null!? " & tTraceString & rRow.DISPLAYTEXT)
                         Else
                             tTraceString &= " INITIALINSERT=" & rRow.INITIALINSERT
                         End If
-                        If CheckHash.ContainsKey([rRow].ID) Then
+                        If CheckHash.ContainsKey(rRow.ID) Then
                             Log.Push("ID Collision:" & vbNewLine & "(A)" & tTraceString & vbNewLine & "(B):" & CheckHash.Item(rRow.ID))
                             Log.Debug.Assert(False, "Index collision = (A)" & tTraceString & vbNewLine & "(B):" & CheckHash.Item(rRow.ID), "")
                         Else
-                            CheckHash.Add([rRow].ID, tTraceString)
+                            CheckHash.Add(rRow.ID, tTraceString)
                         End If
                     Next
 
@@ -616,9 +590,6 @@ Public Class WADRTFIsGenerateDB
     Private Shared Function ObtainInitialInsertParameter(ByVal iParamname As String, ByVal iRootPrefix As String) As String
 
 
-        Dim params As BExXSLTArgumentList = New BExXSLTArgumentList()
-
-
         Dim Node As xmlElement = DirectCast(sFullSnippets.SelectSingleNode("//bi:INITIALCONTENT[@name='" + iParamname + "']", BINamespaceManager.xmlnsmgr), XmlElement)
         ' A snippet with 4 characters or fewer of inner markup is treated as missing, and the
         ' default text is used.
@@ -639,9 +610,6 @@ Public Class WADRTFIsGenerateDB
     Private Shared Function ObtainInitialInsertMDItem(ByVal iMDItemname As String, ByVal iRootPrefix As String, Optional ByVal iMDItemClass As String = "ITE") As String
 
 
-        Dim params As BExXSLTArgumentList = New BExXSLTArgumentList()
-
-
         Dim Node As xmlElement = DirectCast(sFullSnippets.SelectSingleNode("//bi:INITIALCONTENT[@name='" + iMDItemname + "']", BINamespaceManager.xmlnsmgr), XmlElement)
         If Node IsNot Nothing AndAlso Node.InnerXml.Length > 4 Then
             Dim xstr As String = NiceNodeFragmentString(Node.FirstChild, 0)
@@ -653,7 +621,7 @@ Public Class WADRTFIsGenerateDB
             Dim r As String
             If md IsNot Nothing Then
                 r = md.Data
-                While r <> [String].Empty AndAlso Char.IsWhiteSpace(r(0))
+                While r <> String.Empty AndAlso Char.IsWhiteSpace(r(0))
                     r = r.Substring(1)
                 End While
                 If r.StartsWith("<bi:") Then
