@@ -231,7 +231,7 @@ Public Class WADMetadataGeneration
         Log.Push("GenerateIntellisenseDB:End")
     End Sub
 
-    Private mStepNr As Integer = 00
+    Private mStepNr As Integer = 0
 
     ''' <summary>
     ''' Each call is counted in mStepNr. A negative iNr is raised as its absolute value, so -40
@@ -381,10 +381,10 @@ Public Class WADMetadataGeneration
         Catch lex As Exception
 
         End Try
-        CType(BExCommonData.MergeDataSet(ldtsMD, _
+        BExCommonData.MergeDataSet(ldtsMD, _
                  i_rootdirFN & StripBWURN(Resources.DTSMimeDirectoriesSYSTEM), _
                 EnumDataSetMergingOptions.TableStyles_Merge _
-                 ), WADStyleSheetServices.DTSMimeDirectories).WriteXml( _
+                 ).WriteXml( _
                    i_rootdirFN & StripBWURN(Resources.DTSMimeDirectoriesUSER))
 
     End Sub
@@ -435,7 +435,6 @@ Public Class WADMetadataGeneration
 
         Dim l_xnldlp As XmlNodeList = sMDNEWSTRINGXDOC.SelectNodes("m:biwadmd/m:mitemdata/m:id[@dt='DLP']", BINamespaceManager.xmlnsmgr)
         For Each lel_ As XmlElement In l_xnldlp
-            Dim lnsp As String = GetNsp(lel_)
             Dim linnam As String = lel_.GetAttribute("in")
             Dim lcontent As String = lel_.GetAttribute("da")
             Dim lDialogFN As String = i_rootdirFN & StripBWURN(Resources.DialogPath(linnam))
@@ -447,7 +446,6 @@ Public Class WADMetadataGeneration
 
         Dim l_xnlPtt As XmlNodeList = sMDNEWSTRINGXDOC.SelectNodes("m:biwadmd/m:mitemdata/m:id[@dt='PTT']", BINamespaceManager.xmlnsmgr)
         For Each lel_ As XmlElement In l_xnlPtt
-            Dim lnsp As String = GetNsp(lel_)
             Dim linnam As String = lel_.GetAttribute("in")
             Dim lcontent As String = lel_.GetAttribute("da")
             Dim lPatternFN As String = i_rootdirFN & StripBWURN(Resources.PatternStyle(linnam))
@@ -500,7 +498,6 @@ Public Class WADMetadataGeneration
            ByVal i_rootdirFN As String, _
             ByVal iRootPrefix As String)
         Dim lAddSt As New BExXSLTArgumentList
-        Dim larg As New BExXMLDoc
 
         ' Nothing is built when ItemTree0 exists. Otherwise ItemTree0xml is transformed only if it
         ' is missing.
@@ -528,9 +525,6 @@ Public Class WADMetadataGeneration
     ''' "--ENDSNIPPET--".
     ''' </summary>
     Private Sub GenerateItemSnippets(ByVal i_rootdir As String, ByVal iRootPrefix As String)
-        Dim lAddSt As New BExXSLTArgumentList
-        Dim larg As New BExXMLDoc
-
         Log.Debug.Assert(Not sMDNEWSTRINGXDOC Is Nothing, "No information provided")
 
         Dim l_xnlisn As XmlNodeList = sMDNEWSTRINGXDOC.SelectNodes("m:biwadmd/m:mitemdata/m:id[@dt='ISN']", BINamespaceManager.xmlnsmgr)

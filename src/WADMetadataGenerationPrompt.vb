@@ -26,7 +26,7 @@ Public Class WADMetaDataGenerationPrompt
         Me.Close()
     End Sub
 
-    Private Sub bntLogon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogon.Click
+    Private Sub btnLogon_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLogon.Click
         btnCancel.Enabled = False
         btnLogon.Enabled = False
         Log.Push(Log.Level.Info, "$Pre Logon ...", Nothing)
@@ -143,7 +143,7 @@ Public Class WADMetaDataGenerationPrompt
         Me.Text = WADR3Text.WADText("330", "BEx Web Application Designer Metadata Download")
         ' The Logon button is hidden, so calling its handler here starts the logon and download as
         ' soon as the dialog loads.
-        bntLogon_Click(Nothing, Nothing)
+        btnLogon_Click(Nothing, Nothing)
     End Sub
 
 End Class
