@@ -5,61 +5,61 @@ Namespace Global.com.sap.bi.et.wad.wadconst
     ''' </summary>
     Public Class Resources
 
-        Private Shared Function L(ByVal iName As String) As String
+        Private Shared Function InLanguageFolder(ByVal iName As String) As String
             Return WADDirectories.WADMDLANG & iName
         End Function
 
         Public Shared ReadOnly Property MDFile() As String
             Get
-                Return L("metadata\wadmetadata.xml")
+                Return InLanguageFolder("metadata\wadmetadata.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property RSWADMDSchemaExplicit() As String
             Get
-                Return L("schema\bi_explicit.xsd")
+                Return InLanguageFolder("schema\bi_explicit.xsd")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSIS() As String
             Get
-                Return L("CONFIG\SYSTEM\dtsIS.xml")
+                Return InLanguageFolder("CONFIG\SYSTEM\dtsIS.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSISHandcrafted() As String
             Get
-                Return L("CONFIG\SYSTEM\dtsIS_handcrafted.xml")
+                Return InLanguageFolder("CONFIG\SYSTEM\dtsIS_handcrafted.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSTableStylesSYSTEM() As String
             Get
-                Return L("CONFIG\SYSTEM\TableStyles.xml")
+                Return InLanguageFolder("CONFIG\SYSTEM\TableStyles.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSTableStylesUSER() As String
             Get
-                Return L("CONFIG\USER\TableStyles.xml")
+                Return InLanguageFolder("CONFIG\USER\TableStyles.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSMimeDirectoriesSYSTEM() As String
             Get
-                Return L("CONFIG\SYSTEM\MimeDirectories.xml")
+                Return InLanguageFolder("CONFIG\SYSTEM\MimeDirectories.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DTSMimeDirectoriesUSER() As String
             Get
-                Return L("CONFIG\USER\MimeDirectories.xml")
+                Return InLanguageFolder("CONFIG\USER\MimeDirectories.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property PT_VALIDATION_RULES_T() As String
             Get
-                Return L("templates\PT_VALIDATION_RULES_T.xml")
+                Return InLanguageFolder("templates\PT_VALIDATION_RULES_T.xml")
             End Get
         End Property
 
@@ -77,13 +77,13 @@ Namespace Global.com.sap.bi.et.wad.wadconst
 
         Public Shared ReadOnly Property DialogConfigNewFile() As String
             Get
-                Return L("dialogs\DialogConfigNew.xml")
+                Return InLanguageFolder("dialogs\DialogConfigNew.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property DialogConfigCommandFile() As String
             Get
-                Return L("dialogs\DialogConfigCommand.xml")
+                Return InLanguageFolder("dialogs\DialogConfigCommand.xml")
             End Get
         End Property
 
@@ -97,43 +97,43 @@ Namespace Global.com.sap.bi.et.wad.wadconst
 
         Public Shared ReadOnly Property ItemTree0() As String
             Get
-                Return L("itemtree\ItemTree0.dat")
+                Return InLanguageFolder("itemtree\ItemTree0.dat")
             End Get
         End Property
 
         Public Shared ReadOnly Property ItemTree0xml() As String
             Get
-                Return L("itemtree\ItemTree0.xml")
+                Return InLanguageFolder("itemtree\ItemTree0.xml")
             End Get
         End Property
 
         Public Shared ReadOnly Property TimeStampFile() As String
             Get
-                Return L("timestamp.txt")
+                Return InLanguageFolder("timestamp.txt")
             End Get
         End Property
 
         Public Shared ReadOnly Property RevisionFile() As String
             Get
-                Return L("revision.txt")
+                Return InLanguageFolder("revision.txt")
             End Get
         End Property
 
         Public Shared ReadOnly Property DownloadUserFile() As String
             Get
-                Return L("download_report.txt")
+                Return InLanguageFolder("download_report.txt")
             End Get
         End Property
 
         Public Shared ReadOnly Property DownloadDumyFile() As String
             Get
-                Return L("download_dummy.txt")
+                Return InLanguageFolder("download_dummy.txt")
             End Get
         End Property
 
         Public Shared ReadOnly Property DownloadTempFile() As String
             Get
-                Return L("download_test.tmp")
+                Return InLanguageFolder("download_test.tmp")
             End Get
         End Property
 
@@ -145,7 +145,7 @@ Namespace Global.com.sap.bi.et.wad.wadconst
 
             Public Shared ReadOnly Property TagListFileLocation() As String
                 Get
-                    If sLocation Is Nothing Then sLocation = L("schema\taglist.xml")
+                    If sLocation Is Nothing Then sLocation = InLanguageFolder("schema\taglist.xml")
                     Return sLocation
                 End Get
             End Property
@@ -157,7 +157,7 @@ Namespace Global.com.sap.bi.et.wad.wadconst
 
         Public Class WADImages
             Public Shared Function WADMDItemInitialPreviewPath(ByVal iType As String) As String
-                Return L("mime\preview\" & iType & ".gif")
+                Return InLanguageFolder("mime\preview\" & iType & ".gif")
             End Function
         End Class
 
@@ -168,32 +168,32 @@ Namespace Global.com.sap.bi.et.wad.wadconst
     ''' </summary>
     Public Class rules
 
-        Private Shared Function R(ByVal iFile As String) As String
+        Private Shared Function RuleFile(ByVal iFile As String) As String
             Return WADDirectories.WADMDLANG & "transform\rules\" & iFile
         End Function
 
         Public Shared ReadOnly Property RSWADMD2Schema() As String
             Get
-                Return R("RSWADMD2Schema.xsl")
+                Return RuleFile("RSWADMD2Schema.xsl")
             End Get
         End Property
 
         Public Shared ReadOnly Property Metadata2NewDialogTree() As String
             Get
-                Return R("Metadata2NewDialogTree.xsl")
+                Return RuleFile("Metadata2NewDialogTree.xsl")
             End Get
         End Property
 
         Public Shared ReadOnly Property Metadata2CommandDialogTree() As String
             Get
-                Return R("Metadata2CommandDialogTree.xsl")
+                Return RuleFile("Metadata2CommandDialogTree.xsl")
             End Get
         End Property
 
         Public Class ItemTree
             Public Shared ReadOnly Property RSWADMD2ItemTab() As String
                 Get
-                    Return R("RSWADMD2ItemTab.xsl")
+                    Return RuleFile("RSWADMD2ItemTab.xsl")
                 End Get
             End Property
         End Class
@@ -201,7 +201,7 @@ Namespace Global.com.sap.bi.et.wad.wadconst
         Public Class Generic2Compact
             Public Shared ReadOnly Property Rule() As String
                 Get
-                    Return R("Generic2Compact.xsl")
+                    Return RuleFile("Generic2Compact.xsl")
                 End Get
             End Property
         End Class
@@ -209,7 +209,7 @@ Namespace Global.com.sap.bi.et.wad.wadconst
         Public Class RSWADMD2ItemParameterSnippet
             Public Shared ReadOnly Property Rule() As String
                 Get
-                    Return R("RSWADMD2ItemParameterSnippet.xsl")
+                    Return RuleFile("RSWADMD2ItemParameterSnippet.xsl")
                 End Get
             End Property
         End Class
@@ -217,7 +217,7 @@ Namespace Global.com.sap.bi.et.wad.wadconst
         Public Class Template2Errors
             Public Shared ReadOnly Property Prepare_Template_Validation() As String
                 Get
-                    Return R("template2errors\Prepare_Template_Validation.xsl")
+                    Return RuleFile("template2errors\Prepare_Template_Validation.xsl")
                 End Get
             End Property
         End Class
